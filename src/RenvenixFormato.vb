@@ -282,12 +282,12 @@ Public Class RenvenixFormato
             End Select
         Else
             Select Case Alinear
-                ' Mid takes Hasta characters starting at Desde. The result is then cut or padded
-                ' to Hasta - Desde + 1 characters.
+                ' Mid takes Hasta characters starting at Desde. The aligned results are then cut or
+                ' padded to Hasta - Desde + 1 characters; cNoAlinear takes just those characters.
                 Case TIPO_ALINTEXTO.cIzquierda : sTmp = RTrim(Mid(Cadena, Desde, Hasta), Hasta - Desde + 1)
                 Case TIPO_ALINTEXTO.cDerecha : sTmp = LTrim(Mid(Cadena, Desde, Hasta), Hasta - Desde + 1)
                 Case TIPO_ALINTEXTO.cCentrado : sTmp = CTrim(Mid(Cadena, Desde, Hasta), Hasta - Desde + 1)
-                Case TIPO_ALINTEXTO.cNoAlinear : sTmp = Mid(Cadena, Desde, Hasta)
+                Case TIPO_ALINTEXTO.cNoAlinear : sTmp = Mid(Cadena, Desde, Hasta - Desde + 1)
             End Select
             Return sTmp
         End If
@@ -397,11 +397,13 @@ Public Class RenvenixFormato
             cPaso = 5
             If nCur <> 0 Then
                 sLiteral = sLiteral & UNIDADES(nCur) & " "
-                If nCur = 1 Then
+                If nCur = 1 And sNumTmp.Substring(1, 3) = "000" Then
                     sLiteral = sLiteral & "millon "
                 Else
                     sLiteral = sLiteral & "millones "
                 End If
+            ElseIf sNumTmp.Substring(1, 2) <> "00" Then
+                sLiteral = sLiteral & "millones "
             End If
         End If
         If cPaso = 5 Then
@@ -462,6 +464,8 @@ Public Class RenvenixFormato
                 Else
                     sLiteral = sLiteral & UNIDADES(nCur) & " mil "
                 End If
+            ElseIf sNumTmp.Substring(5, 1) <> "0" Then
+                sLiteral = sLiteral & "mil "
             End If
         End If
         If cPaso = 8 Then
@@ -497,11 +501,9 @@ Public Class RenvenixFormato
                     Select Case sNumTmp.Substring(10, 1)
                         Case "0" : sLiteral = sLiteral & "veinte "
                         Case "1"
-                            ' A final 21 is written as "veinti " and step 10 then adds "uno ",
-                            ' giving "veinti uno ". DECEN_2's "veintiun" is only used before "mil"
-                            ' or "millones".
-                            sLiteral = sLiteral & "veinti "
-                            cPaso = 10
+                            ' A final 21 is written as one word, "veintiuno ". DECEN_2's
+                            ' "veintiun" is only used before "mil" or "millones".
+                            sLiteral = sLiteral & "veintiuno "
                         Case Else : sLiteral = sLiteral & DECEN_2(CType(sNumTmp.Substring(10, 1), Short)) & " "
                     End Select
                 Case Else
