@@ -69,8 +69,6 @@ Public Class RenvenixFormato
     Public Function CTDec(ByVal Texto As Object) As Decimal
         If IsNumeric(Texto) Then
             Dim nVal As Decimal = CType(CStr(Texto), Decimal)
-            ' A result equal to INT_UNDEF (-1) is returned as 0.
-            If nVal = INT_UNDEF Then nVal = 0
             Return nVal
         Else
             Return 0
@@ -190,8 +188,9 @@ Public Class RenvenixFormato
                 dVal = Math.Round(nImp, 3)
                 ' Ten integer digits, the separator and three decimals make 14 characters.
                 ' Characters 1–12 keep the amount truncated to tenths, and 13–14 are the last two
-                ' decimals. Example: 12.347 gives base 12.3 and 47, which rounds to 12.35.
-                Dim Tmp As String = Format(dVal, "0000000000.000")
+                ' decimals. Example: 12.347 gives base 12.3 and 47, which rounds to 12.35. A
+                ' negative amount is rounded by its absolute value and keeps its sign.
+                Dim Tmp As String = Format(Math.Abs(dVal), "0000000000.000")
                 dBase = CTDec(Mid(Tmp, 1, 12))
                 dDiff = CTDec(Mid(Tmp, 13, 2))
                 Select Case dDiff
@@ -199,7 +198,7 @@ Public Class RenvenixFormato
                     Case 26 To 75 : dDiff = 0.05
                     Case Is > 75 : dDiff = 0.1
                 End Select
-                dVal = dBase + dDiff
+                dVal = Math.Sign(nImp) * (dBase + dDiff)
             Case TIPO_REDONDEO.Red0_10
                 ' Math.Round rounds a midpoint to the even digit by default, so 2.25 becomes 2.2
                 ' and 2.35 becomes 2.4.
@@ -207,8 +206,8 @@ Public Class RenvenixFormato
             Case TIPO_REDONDEO.Red0_50
                 dVal = Math.Round(nImp, 2)
                 ' Fix truncates toward zero, so only the fraction decides. Under 0.26 it adds 0,
-                ' up to 0.75 it adds 0.5, and above that it adds 1. Example: 12.30 gives 12.5 and
-                ' 12.80 gives 13.
+                ' up to 0.75 it adds 0.5, and above that it adds 1, away from zero. Example: 12.30
+                ' gives 12.5, 12.80 gives 13 and -12.30 gives -12.5.
                 dBase = Fix(dVal)
                 dDiff = Math.Round(Math.Abs(nImp - dBase), 2)
                 Select Case dDiff
@@ -216,7 +215,7 @@ Public Class RenvenixFormato
                     Case 0.26 To 0.75 : dDiff = 0.5
                     Case Is > 0.75 : dDiff = 1
                 End Select
-                dVal = dBase + dDiff
+                dVal = dBase + Math.Sign(nImp) * dDiff
             Case TIPO_REDONDEO.Red1_00
                 dVal = Math.Round(nImp, 0)
         End Select
@@ -456,10 +455,10 @@ Public Class RenvenixFormato
             nCur = CType(sNumTmp.Substring(7, 1), Short)
             cPaso = 8
             If nCur <> 0 Then
-                ' When the amount starts at the thousands digit and that digit is 1, it is written
-                ' as "mil", not "un mil". Example: 1000 gives "mil ", while 31000 gives "treinta y
-                ' un mil ".
-                If nCur = 1 And sLiteral.Length = 0 Then
+                ' When the thousands digit is 1 and no hundreds or tens of thousands come before it,
+                ' it is written as "mil", not "un mil". Example: 1000 gives "mil " and 1001000 "un
+                ' millon mil ", while 31000 gives "treinta y un mil ".
+                If nCur = 1 And sNumTmp.Substring(5, 2) = "00" Then
                     sLiteral = sLiteral & "mil "
                 Else
                     sLiteral = sLiteral & UNIDADES(nCur) & " mil "
@@ -577,6 +576,10 @@ Public Class RenvenixFormato
                             ' because nIndex becomes 1 after the increment below.
                             nIndex = 0
                         End If
+                    Case ""
+                        ' The scan passed the end with a "(" still open: the result is 0, as for
+                        ' a ")" found before any "(".
+                        Return 0
                 End Select
                 nIndex += 1
             End While

@@ -46,7 +46,8 @@ Public Class RenvenixRegistro
                 ClaveActual = Registry.Users.CreateSubKey(Seccion)
         End Select
 
-        Abrir = True
+        ' DynData opens no key, so it gives False.
+        Abrir = ClaveActual IsNot Nothing
 
     End Function
 
@@ -114,9 +115,13 @@ Public Class RenvenixRegistro
         If Abierto Then
             ' SetValue picks the registry type from the value's type: Integer is stored as a
             ' DWORD, String as a string, and most other types as their text form.
-            ClaveActual.SetValue(Clave, Valor)
-            Grabar = True
-            If Cerrar Then Me.Cerrar()
+            Try
+                ClaveActual.SetValue(Clave, Valor)
+                Grabar = True
+            Finally
+                ' The key is closed even when SetValue throws, so the next call opens its own.
+                If Cerrar Then Me.Cerrar()
+            End Try
         End If
 
         Return Grabar

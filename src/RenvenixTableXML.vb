@@ -135,8 +135,8 @@ Public Class RenvenixTableXML
     End Function
 
     ''' <summary>
-    ''' Removes every column whose first-row value is null, and needs at least one row and one
-    ''' column on entry. The index advances only when nothing is removed, because a removal shifts
+    ''' Removes every column whose first-row value is null. A table with no rows or no columns is
+    ''' returned as it is. The index advances only when nothing is removed, because a removal shifts
     ''' the next column into the same position. For example, with A null, B set and C null, A is
     ''' removed, then B is kept, then C is removed, and the loop stops at index 1 with 1 column
     ''' left.
@@ -144,13 +144,13 @@ Public Class RenvenixTableXML
     Private Function BorrarCampoNULL(ByVal dtDato As DataTable) As DataTable
         Dim intColumna As Integer
 
-        Do
+        Do While dtDato.Rows.Count > 0 AndAlso intColumna < dtDato.Columns.Count
             If dtDato.Rows(0).IsNull(dtDato.Columns(intColumna).ColumnName) Then
                 dtDato.Columns.Remove(dtDato.Columns(intColumna).ColumnName)
             Else
                 intColumna += 1
             End If
-        Loop Until intColumna = dtDato.Columns.Count
+        Loop
 
         Return dtDato
 

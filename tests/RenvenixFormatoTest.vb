@@ -8,6 +8,7 @@ Public Class RenvenixFormatoTest
         Assert.Equal(12, Formato.CTInt("12"))
         Assert.Equal(9999999999L, Formato.CTLng("9999999999"))
         Assert.Equal(2.5D, Formato.CTDec(2.5D))
+        Assert.Equal(-1D, Formato.CTDec("-1"))
         Assert.Equal(7S, Formato.CTShort("7"))
         Assert.Equal("5", Formato.CNullStr(5))
         Assert.Equal(#3/5/2024#, Formato.CNullDate(#3/5/2024#))
@@ -25,8 +26,6 @@ Public Class RenvenixFormatoTest
         Assert.Equal("", Formato.CNullStr(Nothing))
         Assert.Equal("", Formato.CNullStr(DBNull.Value))
         Assert.Equal(#1/1/1950#, Formato.CNullDate(DBNull.Value))
-        ' -1 is the undefined marker, so CTDec gives 0 for it.
-        Assert.Equal(0D, Formato.CTDec("-1"))
     End Sub
 
     <Fact>
@@ -66,11 +65,13 @@ Public Class RenvenixFormatoTest
             {12.22D, RenvenixFormato.TIPO_REDONDEO.Red0_05, 12.2D},
             {12.24D, RenvenixFormato.TIPO_REDONDEO.Red0_05, 12.25D},
             {12.28D, RenvenixFormato.TIPO_REDONDEO.Red0_05, 12.3D},
+            {-12.347D, RenvenixFormato.TIPO_REDONDEO.Red0_05, -12.35D},
             {2.25D, RenvenixFormato.TIPO_REDONDEO.Red0_10, 2.2D},
             {2.35D, RenvenixFormato.TIPO_REDONDEO.Red0_10, 2.4D},
             {12.2D, RenvenixFormato.TIPO_REDONDEO.Red0_50, 12D},
             {12.3D, RenvenixFormato.TIPO_REDONDEO.Red0_50, 12.5D},
-            {12.8D, RenvenixFormato.TIPO_REDONDEO.Red0_50, 13D}}
+            {12.8D, RenvenixFormato.TIPO_REDONDEO.Red0_50, 13D},
+            {-12.3D, RenvenixFormato.TIPO_REDONDEO.Red0_50, -12.5D}}
         For i As Integer = 0 To Casos.GetUpperBound(0)
             Assert.Equal(CDec(Casos(i, 2)), CDec(Formato.RedImporte(CDec(Casos(i, 0)), CType(Casos(i, 1), RenvenixFormato.TIPO_REDONDEO))))
         Next
@@ -99,6 +100,7 @@ Public Class RenvenixFormatoTest
             {21000D, "veintiun mil "}, {31000D, "treinta y un mil "}, {100000D, "cien mil "},
             {200000D, "doscientos mil "}, {500000D, "quinientos mil "},
             {1000000D, "un millon "}, {1500000D, "un millon quinientos mil "},
+            {1001000D, "un millon mil "},
             {21000000D, "veintiun millones "}, {31000000D, "treinta y un millones "},
             {100000000D, "cien millones "}, {101000000D, "ciento un millones "},
             {200000000D, "doscientos millones "}, {1001000000D, "mil un millones "},
@@ -115,6 +117,7 @@ Public Class RenvenixFormatoTest
         Assert.Equal(2.5D, Formato.Calcular("10/4"))
         Assert.Equal(8D, Formato.Calcular("2^3"))
         Assert.Equal(25D, Formato.Calcular("4!+1"))
+        Assert.Equal(-1D, Formato.Calcular("3-5+1"))
     End Sub
 
     <Fact>
@@ -122,6 +125,7 @@ Public Class RenvenixFormatoTest
         Assert.Equal(15D, Formato.Calcular("(2+3)*(4-1)"))
         Assert.Equal(12D, Formato.Calcular("2*(3+(4-1))"))
         Assert.Equal(0D, Formato.Calcular(")1+2("))
+        Assert.Equal(0D, Formato.Calcular("(1+2"))
     End Sub
 
     <Fact>

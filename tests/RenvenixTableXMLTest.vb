@@ -43,6 +43,11 @@ Public Class RenvenixTableXMLTest
         Dim dtSinNulos As DataTable = Tabla().Clone
         TablaXML.XMLDataTable(dtSinNulos, TablaXML.DataTableXML(Tabla(), "Datos", False), False, False)
         Assert.Equal(New String() {"A", "C"}, dtSinNulos.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+
+        Dim dtVacia As DataTable = Tabla().Clone
+        TablaXML.XMLDataTable(dtVacia, "<Datos />", False)
+        Assert.Equal(0, dtVacia.Rows.Count)
+        Assert.Equal(3, dtVacia.Columns.Count)
     End Sub
 
 End Class
