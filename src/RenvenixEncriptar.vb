@@ -1,6 +1,6 @@
 Public Class RenvenixEncriptar
     Public Function EncriptarRenvenix(ByVal Datos As String, ByVal Pass As String, Optional ByVal Hexa As Boolean = False) As String
-        Dim DatosCarac As String, PassCarac As String, DatoPass As String, l As Integer, i As Integer, largo As Integer, Result As String = "", iPass As Integer = 0
+        Dim DatosCarac As String, PassCarac As String, l As Integer, largo As Integer, Result As String = "", iPass As Integer = 0
         ' En caso que el texto tenga numero inpar entonces se le agrega un  "espacio en blanco" al final;
         largo = Len(Datos)
         If largo Mod 2 <> 0 Then
@@ -15,34 +15,34 @@ Public Class RenvenixEncriptar
             '  recorre en caracter de la clave de manera ciclica
             iPass = iPass + 1
         Next
-        Dim excito As String = StrReverse(Left(Result, Len(Result) / 2))
-        Dim malo As String = StrReverse(Right(Result, Len(Result) / 2))
-        Result = excito + malo
+        Dim PrimeraMitad As String = StrReverse(Left(Result, Len(Result) / 2))
+        Dim SegundaMitad As String = StrReverse(Right(Result, Len(Result) / 2))
+        Result = PrimeraMitad + SegundaMitad
         If Hexa Then Result = ASCIItoHEX(Result)
         EncriptarRenvenix = Result
     End Function
 
     Public Function DesEncriptarRenvenix(ByVal Datos As String, ByVal Pass As String, Optional ByVal Hexa As Boolean = False) As String
-        Dim i As Integer, len As Integer, DatosCarac As String, PassCarac As String, Result As String = "", iPass As Integer = 0
+        Dim i As Integer, largo As Integer, DatosCarac As String, PassCarac As String, Result As String = "", iPass As Integer = 0
         If Hexa Then Datos = HEXtoASCII(Datos)
 
-        len = Datos.Length
-        Dim excito As String = StrReverse(Left(Datos, len / 2))
-        Dim malo As String = StrReverse(Right(Datos, len / 2))
-        Datos = excito + malo
+        largo = Datos.Length
+        Dim PrimeraMitad As String = StrReverse(Left(Datos, largo / 2))
+        Dim SegundaMitad As String = StrReverse(Right(Datos, largo / 2))
+        Datos = PrimeraMitad + SegundaMitad
 
-        len = Datos.Length
-        For i = 0 To len - 1
+        largo = Datos.Length
+        For i = 0 To largo - 1
             DatosCarac = Datos.Substring(i, 1)
             PassCarac = Pass.Substring(iPass, 1)
 
-            ' Continua el proceso del algoritmo de encriptacion, en este caso se detalle el modo de descompilar
+            ' Continua el proceso del algoritmo de encriptacion, en este caso se detalle el modo de desencriptar
             Result = Result & Chr(Asc(DatosCarac) Xor Asc(PassCarac))
             If iPass = Pass.Length - 1 Then iPass = -1
             iPass = iPass + 1
         Next
 
-        ' Retorna el valor decompilado contenido en Result.
+        ' Retorna el valor desencriptado contenido en Result.
         DesEncriptarRenvenix = Result
     End Function
 
@@ -50,7 +50,7 @@ Public Class RenvenixEncriptar
         '-------------------------------------------------------------------------------------------------------------------------------
         ' CONVIERTE DE ASCII A HEXADECIMAL
         '-------------------------------------------------------------------------------------------------------------------------------
-        Dim lLen, lMyByte, j As Integer
+        Dim lLen, j As Integer
         Dim sHexData, sHexCharacter As String
 
         sHexCharacter = "" : sHexData = "" : lLen = Len(sAsciiData)
@@ -58,7 +58,6 @@ Public Class RenvenixEncriptar
             sHexCharacter = Hex(Asc(Mid(sAsciiData, j, 1)))  ' Get the ASCII value and convert it to Hex
             If Len(sHexCharacter) < 2 Then sHexCharacter = "0" & sHexCharacter
             sHexData = sHexData & sHexCharacter
-            sHexCharacter = ""
         Next
 
         ASCIItoHEX = sHexData
@@ -74,7 +73,6 @@ Public Class RenvenixEncriptar
         For j = 1 To lLen Step 2
             sAsciiCharacter = Chr(CInt("&H" & Mid(sHexData, j, 2)))
             sAsciiStr = sAsciiStr & sAsciiCharacter
-            sAsciiCharacter = ""
         Next
 
         HEXtoASCII = sAsciiStr
