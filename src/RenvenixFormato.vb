@@ -9,7 +9,6 @@ Public Class RenvenixFormato
     Private CENTENAS() As String = {"", "cien", "doscientos", "trescientos", "cuatrocientos", "quinientos", "seiscientos", "setecientos", "ochocientos", "novecientos"}
 
     Private Const STRING_UNDEF As String = ""
-    Private Const INT_UNDEF As Integer = -1
     Private Const DATE_UNDEF As String = "1950-1-1"
     Private Const BOOL_UNDEF As Boolean = False
 
@@ -68,8 +67,7 @@ Public Class RenvenixFormato
 
     Public Function CTDec(ByVal Texto As Object) As Decimal
         If IsNumeric(Texto) Then
-            Dim nVal As Decimal = CType(CStr(Texto), Decimal)
-            Return nVal
+            Return CType(CStr(Texto), Decimal)
         Else
             Return 0
         End If
@@ -116,19 +114,13 @@ Public Class RenvenixFormato
     End Function
 
     Public Function FechaSQL(ByVal Fecha As Date) As String
-        Dim Texto As String
-
         ' The date is digits only, in year-month-day order, so its form does not depend on the
         ' regional date setting.
-        Texto = "'" & Format(CDate(Fecha), "yyyyMMdd") & "'"
-        Return Texto
+        Return "'" & Format(Fecha, "yyyyMMdd") & "'"
     End Function
 
     Public Function FechaHoraSQL(ByVal Fecha As Date) As String
-        Dim Texto As String
-
-        Texto = "'" & Format(CDate(Fecha), "yyyyMMdd HH:mm:ss") & "'"
-        Return Texto
+        Return "'" & Format(Fecha, "yyyyMMdd HH:mm:ss") & "'"
     End Function
 
     Public Function NumSQL(ByVal Numero As Object) As String
@@ -144,10 +136,8 @@ Public Class RenvenixFormato
     End Function
 
     Public Function TextoSQL(ByVal Texto As String) As String
-        Dim Temp As String
         ' Doubled single quotes keep the text inside the literal. Texto must not be Nothing.
-        Temp = "'" & Texto.Replace("'", "''") & "'"
-        Return Temp
+        Return "'" & Texto.Replace("'", "''") & "'"
     End Function
 
     Public Function TextoLikeSQL(ByVal Texto As String, ByVal TipoLike As TIPO_LIKE) As String
@@ -293,9 +283,8 @@ Public Class RenvenixFormato
     End Function
 
     Public Function AjustoNumero(ByVal Numero As Decimal, ByVal Largo As Short, ByVal DecNum As Short) As String
-        Dim sTmp As String
         Dim nDec As Integer
-        Dim sFormat As String = CStr(0)
+        Dim sFormat As String = "0"
 
         Select Case DecNum
             Case 1 : nDec = 10
@@ -309,8 +298,7 @@ Public Class RenvenixFormato
         ' decimals gives "00001230". A DecNum outside 1–3 leaves the value unscaled.
         Numero = Redondeo(Numero, DecNum) * nDec
         ' More digits than Largo are not cut, so the result can be longer than Largo.
-        sTmp = Format(Numero, sFormat.PadLeft(Largo, "0"))
-        Return sTmp
+        Return Format(Numero, sFormat.PadLeft(Largo, "0"))
     End Function
 
     Public Function EscribirNumero(ByVal Nro As Decimal) As String
@@ -650,7 +638,7 @@ Public Class RenvenixFormato
         Dim i As Integer
         Dim tmp, Result As String
         If Pos <= Len(expr) Then
-            For i = CType(Pos, Integer) To Len(expr)
+            For i = Pos To Len(expr)
                 tmp = Mid(expr, i, 1)
                 ' Spaces, the decimal separator and a sign are accepted, but a sign only before
                 ' any digit. Reading stops at the first other character.
@@ -660,10 +648,10 @@ Public Class RenvenixFormato
                     ' An "e" continues the number as an exponent. The exponent is read by a
                     ' recursive call, and then the loop ends.
                     If LCase(tmp) = "e" Then
-                        Result = Result & "E" & GetNumFrom(CType(i + 1, Integer), expr)
-                        i = CType(Len(expr), Integer)
+                        Result = Result & "E" & GetNumFrom(i + 1, expr)
+                        i = Len(expr)
                     Else
-                        i = CType(Len(expr), Integer)
+                        i = Len(expr)
                     End If
                 End If
             Next
@@ -708,7 +696,7 @@ Public Class RenvenixFormato
         End If
         ' The left operand is collected by walking backward from the operator. pos1 ends at its
         ' first character.
-        For ctr = CType(pos2 - 1, Integer) To 1 Step -1
+        For ctr = pos2 - 1 To 1 Step -1
             temp = Mid(expr, ctr, 1)
             If (Asc(temp) >= Asc("0") And Asc(temp) <= Asc(":")) Or temp = " " Or temp = NumberFormatInfo.CurrentInfo.NumberDecimalSeparator Or LCase(temp) = "e" Or (temp = "-" And ctr = 1) Then
                 temp1 = temp & temp1
@@ -772,7 +760,7 @@ Public Class RenvenixFormato
                                Optional ByVal nBytes As Integer = 0, _
                                Optional ByVal bDerecha As Boolean = False) As String
 
-        Dim sTemp, sBinario As String
+        Dim sTemp As String
         Dim i, nLen As Integer
         Dim sNumero, sTest As String
 
@@ -806,9 +794,9 @@ Public Class RenvenixFormato
         If nBytes > 0 Then
             For i = Len(sTemp) To nBytes - 1
                 If bDerecha Then
-                    sTemp = sTemp & Chr(Val("00"))
+                    sTemp = sTemp & Chr(0)
                 Else
-                    sTemp = Chr(Val("00")) & sTemp
+                    sTemp = Chr(0) & sTemp
                 End If
             Next
         End If
@@ -817,7 +805,7 @@ Public Class RenvenixFormato
 
 
     Public Function BCDtoASCII(ByVal sString As String) As String
-        Dim sSigno, sSegundo, sBinario, sTmp As String
+        Dim sPrimero, sSegundo, sBinario, sTmp As String
         Dim nCur As Integer
         Dim nCifra As Integer
 
@@ -827,9 +815,9 @@ Public Class RenvenixFormato
             sBinario = PasaDECABinario(nCifra, 8)
             ' Each character gives two hex digits: the high nibble first, then the low one.
             ' Example: code 35 gives "23".
-            sSigno = PasaBINASCII(Mid(sBinario, 1, 4))
+            sPrimero = PasaBINASCII(Mid(sBinario, 1, 4))
             sSegundo = PasaBINASCII(Mid(sBinario, 5, 4))
-            sTmp = Trim(sTmp & sSigno & sSegundo)
+            sTmp = Trim(sTmp & sPrimero & sSegundo)
         Next nCur
         sTmp = Trim(sTmp)
         BCDtoASCII = sTmp
@@ -960,8 +948,8 @@ Public Class RenvenixFormato
             nExpo = 0
             ' Each "1" adds 2 raised to its distance from the right end. Example: "101" gives 4 +
             ' 1 = 5.
-            While InStr(nExpo + 1, sTmp, "1", 1) <> 0
-                nExpo = InStr(nExpo + 1, sTmp, "1", 1)
+            While InStr(nExpo + 1, sTmp, "1", CompareMethod.Text) <> 0
+                nExpo = InStr(nExpo + 1, sTmp, "1", CompareMethod.Text)
                 nDecimal = nDecimal + Exponencial(2, Len(sTmp) - nExpo)
             End While
             PasaBINADecimal = nDecimal
