@@ -30,7 +30,6 @@ Public Class RenvenixRegistro
                           Optional ByVal SeccionRegistro As RenvenixSeccionRegistro = RenvenixSeccionRegistro.CurrentUser) As Boolean
         ' CreateSubKey opens the key or creates it when it is missing, so even a read can create a
         ' section. Exceptions from CreateSubKey reach the caller.
-        Abrir = False
         Select Case SeccionRegistro
             Case RenvenixSeccionRegistro.ClassesRoot
                 ClaveActual = Registry.ClassesRoot.CreateSubKey(Seccion)
@@ -139,12 +138,10 @@ Public Class RenvenixRegistro
         ' Always opens the application key under CurrentUser and deletes the section together with
         ' all of its subkeys. A missing section raises an exception, which is caught and gives
         ' False.
-        Const CurrentUser As RenvenixSeccionRegistro = RenvenixSeccionRegistro.CurrentUser
-
         Dim Abierto As Boolean = True
         BorrarSeccion = False
         If ClaveActual Is Nothing Then
-            Abierto = Me.Abrir(RenvenixRegistroAplicacion, CurrentUser)
+            Abierto = Me.Abrir(RenvenixRegistroAplicacion, RenvenixSeccionRegistro.CurrentUser)
         End If
 
         If Abierto Then
@@ -179,8 +176,7 @@ Public Class RenvenixRegistro
         Dim Abierto As Boolean = True
         ' Returns only value names, not subkey names, and a default value that is set appears as
         ' an empty name.
-        Dim vacio() As String = Nothing
-        ValoresSeccion = vacio
+        ValoresSeccion = Nothing
         If ClaveActual Is Nothing Then
             Abierto = Me.Abrir(RenvenixRegistroAplicacion & Seccion, RenvenixSeccionRegistro.CurrentUser)
         End If
