@@ -514,13 +514,10 @@ Public Class RenvenixFormato
             End If
         End If
         If cPaso = 11 Then
-            cPaso = 12
             ' Cents appear as digits over 100, and only when they are not zero. Example: 15.07
             ' gives "quince con 07/100". An amount of 0 gives an empty string.
             If ((sNumTmp.Substring(12, 1) <> "0") Or (sNumTmp.Substring(13, 1) <> "0")) Then
                 sLiteral = sLiteral & "con " & sNumTmp.Substring(12, 2) & "/100"
-            Else
-                cPaso = 14
             End If
         End If
         Return sLiteral
